@@ -19,12 +19,12 @@
 
         <table id="UsePromoType" runat="server">
             <tr><td colspan="2"><asp:Label ID="lb1" runat="server" Text="Promotion type" /></td></tr>
-            <tr><td><asp:RadioButton ID="RdoType_1" runat="server" GroupName="PromoType" Text="Discount percent" /></td>
+            <tr><td><asp:RadioButton ID="RdoType_1" runat="server" GroupName="TypeGroup" Text="Discount percent" /></td>
                 <td><asp:TextBox ID="txtDiscountPercent" runat="server" /> <asp:Label ID="lbb0" runat="server" Text="%" /></td></tr>
-            <tr><td><asp:RadioButton ID="RdoType_2" runat="server" GroupName="PromoType" Text="Discount amount" /></td>
+            <tr><td><asp:RadioButton ID="RdoType_2" runat="server" GroupName="TypeGroup" Text="Discount amount" /></td>
                 <td><asp:TextBox ID="txtDiscountAmount" runat="server" /> <asp:Label ID="lbb1" runat="server" Text="Baht" /></td></tr>
-            <tr><td colspan="2"><asp:RadioButton ID="RdoType_3" runat="server" GroupName="PromoType" Text="Discount set for each product" /></td></tr>
-            <tr><td colspan="2"><asp:RadioButton ID="RdoType_4" runat="server" GroupName="PromoType" Text="Buy and get" /></td></tr>
+            <tr><td colspan="2"><asp:RadioButton ID="RdoType_3" runat="server" GroupName="TypeGroup" Text="Discount set for each product" /></td></tr>
+            <tr><td colspan="2"><asp:RadioButton ID="RdoType_4" runat="server" GroupName="TypeGroup" Text="Buy and get" /></td></tr>
             <tr><td><asp:RadioButton ID="RdoType_4_1" runat="server" GroupName="BaseOn" Text="Every number of pieces" /></td>
                 <td><asp:TextBox ID="txtEveryAmount" runat="server" /> <asp:Label ID="lbb2" runat="server" Text="Pieces" /></td></tr>
             <tr><td><asp:RadioButton ID="RdoType_4_3" runat="server" GroupName="BaseOn" Text="Every price amount" /></td>
