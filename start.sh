@@ -10,7 +10,7 @@ SOCK=$RUN/mysql.sock
 mkdir -p "$RUN"
 
 need=""
-for p in mono-complete mono-fastcgi-server4 nginx-light mariadb-server; do
+for p in mono-complete mono-fastcgi-server4 nginx-light mariadb-server curl; do
     dpkg -s $p >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then

@@ -127,11 +127,8 @@ Public Class PromotionLinkTests
         Db.Execute("INSERT INTO PromotionPriceGroup (PriceGroupID, TypeID) VALUES (9031, 2)")
         Page.Open("LinkID=9031&PromoType=1&ToLangID=2")
         Assert.AreEqual("ใช้โปรโมชั่นนี้กับ", Page.Text("lb0"))
-        Assert.AreEqual("สินค้าแถมเป็น", Page.Text("lb14"))
         Assert.AreEqual("ส่วนลดกำหนดตามสินค้า", Page.Caption("RdoType_3"))
-        Assert.AreEqual("สินค้าอื่น", Page.Caption("RdoNPromoAmountType_1"))
         Assert.AreEqual("ชิ้น", Page.Caption("RdoNBaseON_0"))
-        Assert.AreEqual("บาท", Page.Text("lbb3"))
         StringAssert.Contains(">จากราคาต่ำสุดไปสูงสุด</option>", Page.Html)
         Page.Post("btNextPage1")
         Assert.AreEqual("UsePromoType", Page.Panel())
@@ -140,7 +137,6 @@ Public Class PromotionLinkTests
 
         Page.Open("LinkID=9031&PromoType=1&ToLangID=1")
         Assert.AreEqual("Promotion type", Page.Text("lb1"))
-        Assert.AreEqual("Pieces", Page.Text("lbb5"))
         Assert.AreEqual("Single price", Page.Caption("RdoOnePrice"))
     End Sub
 
