@@ -12,17 +12,16 @@ Public Class PageClient
     Private Url As String
     Private Cookies As New CookieContainer
 
-    Public Function Open(ByVal Query As String) As String
+    Public Sub Open(ByVal Query As String)
         Url = BaseUrl & "?" & Query
         Html = Send("GET", Nothing)
-        Return Html
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Values are "name=value"; a name given replaces what the form holds under it, and
     ''' "name=" leaves it empty.
     ''' </summary>
-    Public Function Post(ByVal Button As String, ByVal ParamArray Values() As String) As String
+    Public Sub Post(ByVal Button As String, ByVal ParamArray Values() As String)
         Dim fields As List(Of String()) = FormFields()
         For Each value As String In Values
             Dim name As String = value.Split("="c)(0)
@@ -38,8 +37,7 @@ Public Class PageClient
             body.Add(Uri.EscapeDataString(f(0)) & "=" & Uri.EscapeDataString(f(1)))
         Next
         Html = Send("POST", String.Join("&", body))
-        Return Html
-    End Function
+    End Sub
 
     Private Function Send(ByVal Method As String, ByVal Body As String) As String
         Dim request As HttpWebRequest = WebRequest.Create(Url)
