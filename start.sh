@@ -24,7 +24,7 @@ if ! mariadb-admin --socket="$SOCK" ping >/dev/null 2>&1; then
             --lower-case-table-names=1 >"$RUN/install-db.log"
     fi
     nohup setsid mariadbd --no-defaults --datadir="$RUN/data" --user=root --lower-case-table-names=1 --bind-address=127.0.0.1 \
-        --port=3306 --socket="$SOCK" --pid-file="$RUN/mariadb.pid" --wait-timeout=60 >"$RUN/mariadb.log" 2>&1 &
+        --port=3306 --socket="$SOCK" --pid-file="$RUN/mariadb.pid" >"$RUN/mariadb.log" 2>&1 &
     for i in $(seq 60); do
         mariadb-admin --socket="$SOCK" ping >/dev/null 2>&1 && break
         sleep 1

@@ -25,7 +25,7 @@ Namespace ClsPromotions
         ''' Stores the discount settings of one price group. OverPrice is stored only when it is
         ''' positive, otherwise it is left empty.
         ''' </summary>
-        Public Shared Sub UpdatePromotionPriceGroup(ByVal objCnn As MySqlConnection, ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objTran As MySqlTransaction, ByVal PriceGroupID As Integer, ByVal TypeID As Integer, ByVal PercentDiscount As Integer, ByVal DiscountAmount As Integer, ByVal OverPrice As Integer, ByVal StaffID As Integer, ByVal AmountType As Integer, ByVal NPromotionBaseOn As Integer, ByVal NPromotionAmountTypeProduct As Integer, ByVal DiscountFromMinPriceTOMax As Integer, ByVal ProductAmount As Integer, ByVal PriceAmount As Integer, ByVal BonusProductAmount As Integer, Optional ByVal PriceType As Integer = 0)
+        Public Shared Sub UpdatePromotionPriceGroup(ByVal objCnn As MySqlConnection, ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objTran As MySqlTransaction, ByVal PriceGroupID As Integer, ByVal TypeID As Integer, ByVal PercentDiscount As Integer, ByVal DiscountAmount As Decimal, ByVal OverPrice As Decimal, ByVal StaffID As Integer, ByVal AmountType As Integer, ByVal NPromotionBaseOn As Integer, ByVal NPromotionAmountTypeProduct As Integer, ByVal DiscountFromMinPriceTOMax As Integer, ByVal ProductAmount As Integer, ByVal PriceAmount As Decimal, ByVal BonusProductAmount As Integer, Optional ByVal PriceType As Integer = 0)
             Dim OverPriceValue As Object = DBNull.Value
             If OverPrice > 0 Then
                 OverPriceValue = OverPrice

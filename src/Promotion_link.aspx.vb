@@ -330,7 +330,7 @@ Public Class Promotions_Promotion_link
 
                             ElseIf PriceTypeTable.Rows(0)("PercentDiscount") = 0 And PriceTypeTable.Rows(0)("DiscountAmount") > 0 Then
                                 RdoType_2.Checked = True
-                                txtDiscountAmount.Text = Format(PriceTypeTable.Rows(0)("DiscountAmount"), "###0")
+                                txtDiscountAmount.Text = Format(PriceTypeTable.Rows(0)("DiscountAmount"), "#,##0.00")
                             End If
 
                         ElseIf PriceTypeTable.Rows(0)("AmountType") = 100 Then
@@ -422,6 +422,11 @@ Public Class Promotions_Promotion_link
 
 
     End Sub
+
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        objCnn.Close()
+    End Sub
+
     ''' <summary>
     ''' Every call sets the display style on all nine panels, so exactly one panel is visible
     ''' afterwards. The numbers are panel numbers: 1, 3, 4 and 5 are the selection lists matching
@@ -529,15 +534,15 @@ Public Class Promotions_Promotion_link
     Protected Sub btYes_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btYes.Click
 
         Dim ID1 As Integer = 0
-        Dim ID2 As Integer = 0
+        Dim ID2 As Decimal = 0
         Dim ID3 As Integer = 0
         Dim PromotionBaseOn As Integer = 0
         Dim NAmountType As Integer = 0
         Dim ID4 As Integer = 0
-        Dim ID5 As Integer = 0
+        Dim ID5 As Decimal = 0
         Dim ID6 As Integer = 0
         Dim PriceTypeID As Integer = 0
-        Dim OverPrice As Integer = 0
+        Dim OverPrice As Decimal = 0
 
         ' The outer case is the discount TypeID. The inner branch is the PromoType hidden field,
         ' where 1 is the detailed discount form and 2 uses the promotion level panel.
@@ -548,9 +553,9 @@ Public Class Promotions_Promotion_link
                     If RdoType_1.Checked = True Then
 
                         If IsNumeric(txtDiscountPercent.Text) = True Then
-                            ' ID1 and the other ID values are Integers, so numeric text is rounded
-                            ' to a whole number on assignment. Text that is not numeric leaves the
-                            ' value at 0.
+                            ' ID1 and the other counts are Integers, so numeric text is rounded to a
+                            ' whole number on assignment. The amounts ID2, ID5 and OverPrice are
+                            ' Decimals. Text that is not numeric leaves the value at 0.
                             ID1 = txtDiscountPercent.Text
                         End If
                     End If
@@ -645,7 +650,7 @@ Public Class Promotions_Promotion_link
                     End If
 
                     ' OverPrice stays 0 for text that is not numeric, for zero and for negative
-                    ' input. Only a positive number is stored, rounded to a whole number.
+                    ' input. Only a positive number is stored.
                     If IsNumeric(txtPriceForProductMoreThan.Text) = False Then
                         OverPrice = 0
                     Else

@@ -33,6 +33,13 @@ Public Class PromotionLinkTests
         Assert.AreEqual(2, Page.Options("Coupon"))
         Assert.AreEqual(2, Page.Options("Voucher"))
         Assert.AreEqual("9001", Page.Value("PriceGroupID"))
+
+        ' Each request gives its connection back, so five more requests open no new ones.
+        Dim before As Integer = Db.Rows("SHOW STATUS LIKE 'Threads_connected'").Rows(0)(1)
+        For n As Integer = 1 To 5
+            Page.Open("LinkID=9001&PromoType=1&ToLangID=1")
+        Next
+        Assert.Less(Db.Rows("SHOW STATUS LIKE 'Threads_connected'").Rows(0)(1) - before, 3)
     End Sub
 
     ' Job 2
@@ -57,7 +64,7 @@ Public Class PromotionLinkTests
     <Test>
     Public Sub RestoreEachPromoType1Form()
         Db.Execute("INSERT INTO PromotionPriceGroup (PriceGroupID, TypeID, PercentDiscount) VALUES (9011, 2, 15)")
-        Db.Execute("INSERT INTO PromotionPriceGroup (PriceGroupID, TypeID, DiscountAmount) VALUES (9012, 2, 40)")
+        Db.Execute("INSERT INTO PromotionPriceGroup (PriceGroupID, TypeID, DiscountAmount) VALUES (9012, 2, 40.5)")
         Db.Execute("INSERT INTO PromotionPriceGroup (PriceGroupID, TypeID, PercentDiscount, DiscountAmount) VALUES (9013, 2, 15, 40)")
         Db.Execute("INSERT INTO PromotionPriceGroup (PriceGroupID, TypeID, AmountType) VALUES (9014, 2, 100)")
         Db.Execute("INSERT INTO PromotionPriceGroup (PriceGroupID, TypeID, AmountType, PriceType, DiscountAmount, NPromotionBaseOn, ProductAmount, NPromotionAmountTypeProduct) VALUES (9015, 2, 1, 1, 99, 1, 3, 1)")
@@ -72,7 +79,7 @@ Public Class PromotionLinkTests
 
         Page.Open("LinkID=9012&PromoType=1&ToLangID=1")
         Assert.IsTrue(Page.Checked("RdoType_2"))
-        Assert.AreEqual("40", Page.Value("txtDiscountAmount"))
+        Assert.AreEqual("40.50", Page.Value("txtDiscountAmount"))
 
         Page.Open("LinkID=9013&PromoType=1&ToLangID=1")
         Assert.IsFalse(Page.Checked("RdoType_1") Or Page.Checked("RdoType_2"), "percent and amount both set")
@@ -205,7 +212,7 @@ Public Class PromotionLinkTests
         Page.Post("btNextPage1", "RdoPromotionDiscountType=1")
         Page.Post("btNextPage2", "MemberGroup=1", "MemberGroup=3")
         Page.Post("btNextPage3", "TypeGroup=RdoType_1", "txtDiscountPercent=12")
-        Page.Post("btNextPage4", "ddlOrderingPrice=1", "txtPriceForProductMoreThan=250")
+        Page.Post("btNextPage4", "ddlOrderingPrice=1", "txtPriceForProductMoreThan=250.5")
         Page.Post("btYes")
         Assert.AreEqual("Save data successfully.", Page.Text("lb13"))
         StringAssert.DoesNotContain("name=""btYes""", Page.Html)
@@ -217,7 +224,7 @@ Public Class PromotionLinkTests
         Assert.AreEqual(0, row("AmountType"))
         Assert.AreEqual(0, row("BonusProductAmount"))
         Assert.AreEqual(1, row("DiscountFromMinPriceTOMax"))
-        Assert.AreEqual(250, row("OverPrice"))
+        Assert.AreEqual(250.5, row("OverPrice"))
         Assert.AreEqual("1,3", Db.Links(9051))
         Assert.AreEqual(0, Db.Count("PromotionProducts", 9051))
         Assert.AreEqual(1, Db.Count("PromotionBonusProduct", 9051))
@@ -233,11 +240,11 @@ Public Class PromotionLinkTests
 
         ' Every customer: amount discount, links kept, a non-positive over-price left empty.
         Page.Open("LinkID=9052&PromoType=1&ToLangID=1")
-        Page.Post("btYes", "RdoPromotionDiscountType=2", "TypeGroup=RdoType_2", "txtDiscountAmount=30", "txtPriceForProductMoreThan=-5")
+        Page.Post("btYes", "RdoPromotionDiscountType=2", "TypeGroup=RdoType_2", "txtDiscountAmount=30.25", "txtPriceForProductMoreThan=-5")
         Assert.AreEqual("Save data successfully.", Page.Text("lb13"))
         Dim row As DataRow = Db.Group(9052)
         Assert.AreEqual(2, row("TypeID"))
-        Assert.AreEqual(30, row("DiscountAmount"))
+        Assert.AreEqual(30.25, row("DiscountAmount"))
         Assert.IsTrue(IsDBNull(row("OverPrice")))
         Assert.AreEqual("2", Db.Links(9052))
         Assert.AreEqual(0, Db.Count("PromotionProducts", 9052))
@@ -267,15 +274,15 @@ Public Class PromotionLinkTests
 
         ' Vouchers: every 500 Baht, one single price.
         Page.Open("LinkID=9055&PromoType=1&ToLangID=1")
-        Page.Post("btYes", "RdoPromotionDiscountType=5", "Voucher=21", "Voucher=22", "TypeGroup=RdoType_4", "BaseOn=RdoType_4_3", "txtEveryPrice=500", "GetType=RdoOnePrice", "txtOnePrice=199", "BonusProduct=RdoSameProduct")
+        Page.Post("btYes", "RdoPromotionDiscountType=5", "Voucher=21", "Voucher=22", "TypeGroup=RdoType_4", "BaseOn=RdoType_4_3", "txtEveryPrice=500.5", "GetType=RdoOnePrice", "txtOnePrice=199.75", "BonusProduct=RdoSameProduct")
         row = Db.Group(9055)
         Assert.AreEqual(5, row("TypeID"))
         Assert.AreEqual(1, row("AmountType"))
         Assert.AreEqual(1, row("PriceType"))
-        Assert.AreEqual(199, row("DiscountAmount"))
+        Assert.AreEqual(199.75, row("DiscountAmount"))
         Assert.AreEqual(0, row("PercentDiscount"))
         Assert.AreEqual(2, row("NPromotionBaseOn"))
-        Assert.AreEqual(500, row("PriceAmount"))
+        Assert.AreEqual(500.5, row("PriceAmount"))
         Assert.AreEqual("21,22", Db.Links(9055))
     End Sub
 
