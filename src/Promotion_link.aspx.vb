@@ -533,14 +533,14 @@ Public Class Promotions_Promotion_link
 
     Protected Sub btYes_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btYes.Click
 
-        Dim ID1 As Integer = 0
-        Dim ID2 As Decimal = 0
-        Dim ID3 As Integer = 0
+        Dim PercentDiscount As Integer = 0
+        Dim DiscountAmount As Decimal = 0
+        Dim AmountType As Integer = 0
         Dim PromotionBaseOn As Integer = 0
         Dim NAmountType As Integer = 0
-        Dim ID4 As Integer = 0
-        Dim ID5 As Decimal = 0
-        Dim ID6 As Integer = 0
+        Dim ProductAmount As Integer = 0
+        Dim PriceAmount As Decimal = 0
+        Dim BonusProductAmount As Integer = 0
         Dim PriceTypeID As Integer = 0
         Dim OverPrice As Decimal = 0
 
@@ -553,39 +553,38 @@ Public Class Promotions_Promotion_link
                     If RdoType_1.Checked = True Then
 
                         If IsNumeric(txtDiscountPercent.Text) = True Then
-                            ' ID1 and the other counts are Integers, so numeric text is rounded to a
-                            ' whole number on assignment. The amounts ID2, ID5 and OverPrice are
+                            ' PercentDiscount and the counts are Integers, so numeric text is rounded to a
+                            ' whole number on assignment. DiscountAmount, PriceAmount and OverPrice are
                             ' Decimals. Text that is not numeric leaves the value at 0.
-                            ID1 = txtDiscountPercent.Text
+                            PercentDiscount = txtDiscountPercent.Text
                         End If
                     End If
 
                     If RdoType_2.Checked = True Then
 
                         If IsNumeric(txtDiscountAmount.Text) = True Then
-                            ID2 = txtDiscountAmount.Text
+                            DiscountAmount = txtDiscountAmount.Text
                         End If
                     End If
 
                     If RdoType_3.Checked = True Then
-                        ID3 = 100
+                        AmountType = 100
                     End If
 
                     If RdoType_4.Checked = True Then
 
                         If RdoType_4_1.Checked = True Then
                             If IsNumeric(txtEveryAmount.Text) = True Then
-                                ID4 = txtEveryAmount.Text
+                                ProductAmount = txtEveryAmount.Text
                             End If
-                            ' PromotionBaseOn 1 pairs with ID4 (every N products) and 2 pairs with
-                            ' ID5 (every price amount). Page_Load reads them back from
-                            ' ProductAmount and PriceAmount.
+                            ' PromotionBaseOn 1 pairs with ProductAmount (every N products) and 2 pairs
+                            ' with PriceAmount (every price amount). Page_Load reads both columns back.
                             PromotionBaseOn = 1
                         End If
 
                         If RdoType_4_3.Checked = True Then
                             If IsNumeric(txtEveryPrice.Text) = True Then
-                                ID5 = txtEveryPrice.Text
+                                PriceAmount = txtEveryPrice.Text
                             End If
                             PromotionBaseOn = 2
                         End If
@@ -600,52 +599,52 @@ Public Class Promotions_Promotion_link
                             NAmountType = 2
                         End If
 
-                        ' These blocks run in order and overwrite ID1, ID2 and ID3. If more than
-                        ' one of RdoIsDiscount, RdoOnePrice and RdoIsBonus were checked, the last
-                        ' one decides the stored values.
+                        ' These blocks run in order and overwrite PercentDiscount, DiscountAmount and
+                        ' AmountType. If more than one of RdoIsDiscount, RdoOnePrice and RdoIsBonus
+                        ' were checked, the last one decides the stored values.
                         If RdoIsDiscount.Checked = True Then
 
-                            ' A dropdown value of 1 means percent and goes to ID1. Any other value
-                            ' means amount and goes to ID2. The other field is zeroed so that only
-                            ' one of percent or amount is nonzero, which is the test Page_Load
+                            ' A dropdown value of 1 means percent and goes to PercentDiscount. Any other
+                            ' value means amount and goes to DiscountAmount. The other field is zeroed so
+                            ' that only one of percent or amount is nonzero, which is the test Page_Load
                             ' uses to restore the choice.
                             If Me.ddlDisCountTypeAmount.SelectedValue = 1 Then
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID1 = txtDisCountTypeAmount.Text
+                                    PercentDiscount = txtDisCountTypeAmount.Text
                                 End If
 
-                                ID2 = 0
+                                DiscountAmount = 0
                             Else
-                                ID1 = 0
+                                PercentDiscount = 0
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID2 = txtDisCountTypeAmount.Text
+                                    DiscountAmount = txtDisCountTypeAmount.Text
                                 End If
 
                             End If
-                            ' ID3 of 1 marks the discount or single-price form of RdoType_4.
-                            ID3 = 1
+                            ' AmountType of 1 marks the discount or single-price form of RdoType_4.
+                            AmountType = 1
                         End If
 
                         ' A single price is stored as PriceType 1 with the price in the
-                        ' discount-amount column (ID2) and no percent. Page_Load restores
+                        ' discount-amount column and no percent. Page_Load restores
                         ' txtOnePrice from DiscountAmount for the same reason.
                         If RdoOnePrice.Checked = True Then
-                            ID1 = 0
+                            PercentDiscount = 0
                             PriceTypeID = 1
                             If IsNumeric(txtOnePrice.Text) = True Then
-                                ID2 = txtOnePrice.Text
+                                DiscountAmount = txtOnePrice.Text
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoIsBonus.Checked = True Then
 
                             If IsNumeric(txtAmount.Text) = True Then
-                                ID6 = txtAmount.Text
+                                BonusProductAmount = txtAmount.Text
                             End If
-                            ' ID3 of 2 marks the bonus form. ID6 holds the bonus quantity read
-                            ' back from BonusProductAmount.
-                            ID3 = 2
+                            ' AmountType of 2 marks the bonus form. BonusProductAmount holds the bonus
+                            ' quantity.
+                            AmountType = 2
                         End If
                     End If
 
@@ -668,11 +667,11 @@ Public Class Promotions_Promotion_link
 
                     Try
 
-                        ' The argument after the staff ID is ID3, which is stored as the amount
-                        ' type. Page_Load reads it back from AmountType: 0 plain discount, 100
+                        ' The argument after the staff ID is AmountType. Page_Load reads it back from
+                        ' the AmountType column: 0 plain discount, 100
                         ' RdoType_3, 1 discount or single price, 2 bonus. Any new code must be
                         ' handled in both places.
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 1, ID1, ID2, OverPrice, Session("StaffID"), ID3, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6, PriceTypeID)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 1, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), AmountType, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount, PriceTypeID)
 
                         ' Links are replaced, not merged. Every existing PromotionLink row for
                         ' this price group is deleted, and only the items still selected are
@@ -689,10 +688,10 @@ Public Class Promotions_Promotion_link
 
                         Next
 
-                        ' ID3 of 100 comes only from RdoType_3. That mode clears the bonus-product
-                        ' and discount rows. Every other mode clears promotionproducts instead.
-                        ' Changing the codes given to ID3 changes which table is emptied.
-                        If ID3 = 100 Then
+                        ' AmountType of 100 comes only from RdoType_3. That mode clears the
+                        ' bonus-product and discount rows. Every other mode clears promotionproducts
+                        ' instead. Changing the codes given to AmountType changes which table is emptied.
+                        If AmountType = 100 Then
 
                             objDB.sqlExecute("delete from promotionbonusproduct where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
                             objDB.sqlExecute("delete from promotiondiscount where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
@@ -732,9 +731,9 @@ Public Class Promotions_Promotion_link
                     objTran = objCnn.BeginTransaction(System.Data.IsolationLevel.Serializable)
                     Try
                         ' For PromoType 2 the amount type is always 3. The base and product type
-                        ' come from the two radio lists. ID1 to ID6 are still 0 here, because only
-                        ' the PromoType 1 branch fills them.
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 1, ID1, ID2, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6)
+                        ' come from the two radio lists. The amounts and counts are still 0 here,
+                        ' because only the PromoType 1 branch fills them.
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 1, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount)
                         objDB.sqlExecute("DELETE FROM PromotionLink WHERE PriceGroupID=" & CInt(PriceGroupID.Value), objCnn, objTran)
                         For i = 0 To MemberGroup.Items.Count - 1
                             If MemberGroup.Items(i).Selected = True Then
@@ -757,33 +756,33 @@ Public Class Promotions_Promotion_link
                     If RdoType_1.Checked = True Then
 
                         If IsNumeric(txtDiscountPercent.Text) = True Then
-                            ID1 = txtDiscountPercent.Text
+                            PercentDiscount = txtDiscountPercent.Text
                         End If
                     End If
 
                     If RdoType_2.Checked = True Then
 
                         If IsNumeric(txtDiscountAmount.Text) = True Then
-                            ID2 = txtDiscountAmount.Text
+                            DiscountAmount = txtDiscountAmount.Text
                         End If
                     End If
 
                     If RdoType_3.Checked = True Then
-                        ID3 = 100
+                        AmountType = 100
                     End If
 
                     If RdoType_4.Checked = True Then
 
                         If RdoType_4_1.Checked = True Then
                             If IsNumeric(txtEveryAmount.Text) = True Then
-                                ID4 = txtEveryAmount.Text
+                                ProductAmount = txtEveryAmount.Text
                             End If
                             PromotionBaseOn = 1
                         End If
 
                         If RdoType_4_3.Checked = True Then
                             If IsNumeric(txtEveryPrice.Text) = True Then
-                                ID5 = txtEveryPrice.Text
+                                PriceAmount = txtEveryPrice.Text
                             End If
                             PromotionBaseOn = 2
                         End If
@@ -800,35 +799,35 @@ Public Class Promotions_Promotion_link
 
                             If Me.ddlDisCountTypeAmount.SelectedValue = 1 Then
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID1 = txtDisCountTypeAmount.Text
+                                    PercentDiscount = txtDisCountTypeAmount.Text
                                 End If
 
-                                ID2 = 0
+                                DiscountAmount = 0
                             Else
-                                ID1 = 0
+                                PercentDiscount = 0
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID2 = txtDisCountTypeAmount.Text
+                                    DiscountAmount = txtDisCountTypeAmount.Text
                                 End If
 
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoOnePrice.Checked = True Then
-                            ID1 = 0
+                            PercentDiscount = 0
                             PriceTypeID = 1
                             If IsNumeric(txtOnePrice.Text) = True Then
-                                ID2 = txtOnePrice.Text
+                                DiscountAmount = txtOnePrice.Text
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoIsBonus.Checked = True Then
 
                             If IsNumeric(txtAmount.Text) = True Then
-                                ID6 = txtAmount.Text
+                                BonusProductAmount = txtAmount.Text
                             End If
-                            ID3 = 2
+                            AmountType = 2
                         End If
                     End If
 
@@ -850,9 +849,9 @@ Public Class Promotions_Promotion_link
 
                         ' Discount type 2 has no selection list, so PromotionLink is not touched
                         ' in this case.
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 2, ID1, ID2, OverPrice, Session("StaffID"), ID3, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6, PriceTypeID)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 2, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), AmountType, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount, PriceTypeID)
 
-                        If ID3 = 100 Then
+                        If AmountType = 100 Then
                             objDB.sqlExecute("delete from promotionbonusproduct where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
                             objDB.sqlExecute("delete from promotiondiscount where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
                         Else
@@ -884,7 +883,7 @@ Public Class Promotions_Promotion_link
                     Try
                         ' For discount type 2 with PromoType 2, this save updates only the price
                         ' group row. No link or product table is changed.
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 2, ID1, ID2, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 2, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount)
                         objTran.Commit()
                         btNo.Visible = False
                         btYes.Visible = False
@@ -901,33 +900,33 @@ Public Class Promotions_Promotion_link
                     If RdoType_1.Checked = True Then
 
                         If IsNumeric(txtDiscountPercent.Text) = True Then
-                            ID1 = txtDiscountPercent.Text
+                            PercentDiscount = txtDiscountPercent.Text
                         End If
                     End If
 
                     If RdoType_2.Checked = True Then
 
                         If IsNumeric(txtDiscountAmount.Text) = True Then
-                            ID2 = txtDiscountAmount.Text
+                            DiscountAmount = txtDiscountAmount.Text
                         End If
                     End If
 
                     If RdoType_3.Checked = True Then
-                        ID3 = 100
+                        AmountType = 100
                     End If
 
                     If RdoType_4.Checked = True Then
 
                         If RdoType_4_1.Checked = True Then
                             If IsNumeric(txtEveryAmount.Text) = True Then
-                                ID4 = txtEveryAmount.Text
+                                ProductAmount = txtEveryAmount.Text
                             End If
                             PromotionBaseOn = 1
                         End If
 
                         If RdoType_4_3.Checked = True Then
                             If IsNumeric(txtEveryPrice.Text) = True Then
-                                ID5 = txtEveryPrice.Text
+                                PriceAmount = txtEveryPrice.Text
                             End If
                             PromotionBaseOn = 2
                         End If
@@ -944,35 +943,35 @@ Public Class Promotions_Promotion_link
 
                             If Me.ddlDisCountTypeAmount.SelectedValue = 1 Then
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID1 = txtDisCountTypeAmount.Text
+                                    PercentDiscount = txtDisCountTypeAmount.Text
                                 End If
 
-                                ID2 = 0
+                                DiscountAmount = 0
                             Else
-                                ID1 = 0
+                                PercentDiscount = 0
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID2 = txtDisCountTypeAmount.Text
+                                    DiscountAmount = txtDisCountTypeAmount.Text
                                 End If
 
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoOnePrice.Checked = True Then
-                            ID1 = 0
+                            PercentDiscount = 0
                             PriceTypeID = 1
                             If IsNumeric(txtOnePrice.Text) = True Then
-                                ID2 = txtOnePrice.Text
+                                DiscountAmount = txtOnePrice.Text
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoIsBonus.Checked = True Then
 
                             If IsNumeric(txtAmount.Text) = True Then
-                                ID6 = txtAmount.Text
+                                BonusProductAmount = txtAmount.Text
                             End If
-                            ID3 = 2
+                            AmountType = 2
                         End If
                     End If
 
@@ -992,7 +991,7 @@ Public Class Promotions_Promotion_link
 
                     Try
 
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 3, ID1, ID2, OverPrice, Session("StaffID"), ID3, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6, PriceTypeID)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 3, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), AmountType, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount, PriceTypeID)
 
                         objDB.sqlExecute("DELETE FROM PromotionLink WHERE PriceGroupID=" & CInt(PriceGroupID.Value), objCnn, objTran)
                         For i = 0 To StaffRole.Items.Count - 1
@@ -1001,7 +1000,7 @@ Public Class Promotions_Promotion_link
                             End If
                         Next
 
-                        If ID3 = 100 Then
+                        If AmountType = 100 Then
                             objDB.sqlExecute("delete from promotionbonusproduct where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
                             objDB.sqlExecute("delete from promotiondiscount where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
                         Else
@@ -1033,7 +1032,7 @@ Public Class Promotions_Promotion_link
 
                     objTran = objCnn.BeginTransaction(System.Data.IsolationLevel.Serializable)
                     Try
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 3, ID1, ID2, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 3, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount)
                         objDB.sqlExecute("DELETE FROM PromotionLink WHERE PriceGroupID=" & CInt(PriceGroupID.Value), objCnn, objTran)
                         For i = 0 To StaffRole.Items.Count - 1
                             If StaffRole.Items(i).Selected = True Then
@@ -1056,33 +1055,33 @@ Public Class Promotions_Promotion_link
                     If RdoType_1.Checked = True Then
 
                         If IsNumeric(txtDiscountPercent.Text) = True Then
-                            ID1 = txtDiscountPercent.Text
+                            PercentDiscount = txtDiscountPercent.Text
                         End If
                     End If
 
                     If RdoType_2.Checked = True Then
 
                         If IsNumeric(txtDiscountAmount.Text) = True Then
-                            ID2 = txtDiscountAmount.Text
+                            DiscountAmount = txtDiscountAmount.Text
                         End If
                     End If
 
                     If RdoType_3.Checked = True Then
-                        ID3 = 100
+                        AmountType = 100
                     End If
 
                     If RdoType_4.Checked = True Then
 
                         If RdoType_4_1.Checked = True Then
                             If IsNumeric(txtEveryAmount.Text) = True Then
-                                ID4 = txtEveryAmount.Text
+                                ProductAmount = txtEveryAmount.Text
                             End If
                             PromotionBaseOn = 1
                         End If
 
                         If RdoType_4_3.Checked = True Then
                             If IsNumeric(txtEveryPrice.Text) = True Then
-                                ID5 = txtEveryPrice.Text
+                                PriceAmount = txtEveryPrice.Text
                             End If
                             PromotionBaseOn = 2
                         End If
@@ -1099,35 +1098,35 @@ Public Class Promotions_Promotion_link
 
                             If Me.ddlDisCountTypeAmount.SelectedValue = 1 Then
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID1 = txtDisCountTypeAmount.Text
+                                    PercentDiscount = txtDisCountTypeAmount.Text
                                 End If
 
-                                ID2 = 0
+                                DiscountAmount = 0
                             Else
-                                ID1 = 0
+                                PercentDiscount = 0
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID2 = txtDisCountTypeAmount.Text
+                                    DiscountAmount = txtDisCountTypeAmount.Text
                                 End If
 
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoOnePrice.Checked = True Then
-                            ID1 = 0
+                            PercentDiscount = 0
                             PriceTypeID = 1
                             If IsNumeric(txtOnePrice.Text) = True Then
-                                ID2 = txtOnePrice.Text
+                                DiscountAmount = txtOnePrice.Text
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoIsBonus.Checked = True Then
 
                             If IsNumeric(txtAmount.Text) = True Then
-                                ID6 = txtAmount.Text
+                                BonusProductAmount = txtAmount.Text
                             End If
-                            ID3 = 2
+                            AmountType = 2
                         End If
                     End If
 
@@ -1146,7 +1145,7 @@ Public Class Promotions_Promotion_link
 
                     Try
 
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 4, ID1, ID2, OverPrice, Session("StaffID"), ID3, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6, PriceTypeID)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 4, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), AmountType, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount, PriceTypeID)
 
                         objDB.sqlExecute("DELETE FROM PromotionLink WHERE PriceGroupID=" & CInt(PriceGroupID.Value), objCnn, objTran)
 
@@ -1160,7 +1159,7 @@ Public Class Promotions_Promotion_link
 
                         Next
 
-                        If ID3 = 100 Then
+                        If AmountType = 100 Then
 
                             objDB.sqlExecute("delete from promotionbonusproduct where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
                             objDB.sqlExecute("delete from promotiondiscount where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
@@ -1195,7 +1194,7 @@ Public Class Promotions_Promotion_link
 
                     objTran = objCnn.BeginTransaction(System.Data.IsolationLevel.Serializable)
                     Try
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 4, ID1, ID2, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 4, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount)
                         objDB.sqlExecute("DELETE FROM PromotionLink WHERE PriceGroupID=" & CInt(PriceGroupID.Value), objCnn, objTran)
                         For i = 0 To Coupon.Items.Count - 1
                             If Coupon.Items(i).Selected = True Then
@@ -1218,33 +1217,33 @@ Public Class Promotions_Promotion_link
                     If RdoType_1.Checked = True Then
 
                         If IsNumeric(txtDiscountPercent.Text) = True Then
-                            ID1 = txtDiscountPercent.Text
+                            PercentDiscount = txtDiscountPercent.Text
                         End If
                     End If
 
                     If RdoType_2.Checked = True Then
 
                         If IsNumeric(txtDiscountAmount.Text) = True Then
-                            ID2 = txtDiscountAmount.Text
+                            DiscountAmount = txtDiscountAmount.Text
                         End If
                     End If
 
                     If RdoType_3.Checked = True Then
-                        ID3 = 100
+                        AmountType = 100
                     End If
 
                     If RdoType_4.Checked = True Then
 
                         If RdoType_4_1.Checked = True Then
                             If IsNumeric(txtEveryAmount.Text) = True Then
-                                ID4 = txtEveryAmount.Text
+                                ProductAmount = txtEveryAmount.Text
                             End If
                             PromotionBaseOn = 1
                         End If
 
                         If RdoType_4_3.Checked = True Then
                             If IsNumeric(txtEveryPrice.Text) = True Then
-                                ID5 = txtEveryPrice.Text
+                                PriceAmount = txtEveryPrice.Text
                             End If
                             PromotionBaseOn = 2
                         End If
@@ -1261,35 +1260,35 @@ Public Class Promotions_Promotion_link
 
                             If Me.ddlDisCountTypeAmount.SelectedValue = 1 Then
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID1 = txtDisCountTypeAmount.Text
+                                    PercentDiscount = txtDisCountTypeAmount.Text
                                 End If
 
-                                ID2 = 0
+                                DiscountAmount = 0
                             Else
-                                ID1 = 0
+                                PercentDiscount = 0
                                 If IsNumeric(txtDisCountTypeAmount.Text) = True Then
-                                    ID2 = txtDisCountTypeAmount.Text
+                                    DiscountAmount = txtDisCountTypeAmount.Text
                                 End If
 
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoOnePrice.Checked = True Then
-                            ID1 = 0
+                            PercentDiscount = 0
                             PriceTypeID = 1
                             If IsNumeric(txtOnePrice.Text) = True Then
-                                ID2 = txtOnePrice.Text
+                                DiscountAmount = txtOnePrice.Text
                             End If
-                            ID3 = 1
+                            AmountType = 1
                         End If
 
                         If RdoIsBonus.Checked = True Then
 
                             If IsNumeric(txtAmount.Text) = True Then
-                                ID6 = txtAmount.Text
+                                BonusProductAmount = txtAmount.Text
                             End If
-                            ID3 = 2
+                            AmountType = 2
                         End If
                     End If
 
@@ -1308,7 +1307,7 @@ Public Class Promotions_Promotion_link
 
                     Try
 
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 5, ID1, ID2, OverPrice, Session("StaffID"), ID3, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6, PriceTypeID)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 5, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), AmountType, PromotionBaseOn, NAmountType, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount, PriceTypeID)
 
                         objDB.sqlExecute("DELETE FROM PromotionLink WHERE PriceGroupID=" & CInt(PriceGroupID.Value), objCnn, objTran)
 
@@ -1322,7 +1321,7 @@ Public Class Promotions_Promotion_link
 
                         Next
 
-                        If ID3 = 100 Then
+                        If AmountType = 100 Then
 
                             objDB.sqlExecute("delete from promotionbonusproduct where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
                             objDB.sqlExecute("delete from promotiondiscount where pricegroupid=" & CInt(PriceGroupID.Value), objCnn, objTran)
@@ -1357,7 +1356,7 @@ Public Class Promotions_Promotion_link
 
                     objTran = objCnn.BeginTransaction(System.Data.IsolationLevel.Serializable)
                     Try
-                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 5, ID1, ID2, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ID4, ID5, ID6)
+                        ClsPromotions.ClsPromotion.UpdatePromotionPriceGroup(objCnn, objDB, objTran, PriceGroupID.Value, 5, PercentDiscount, DiscountAmount, OverPrice, Session("StaffID"), 3, RdoNBaseON.SelectedValue, RdoNPromoAmountType.SelectedValue, Me.ddlOrderingPrice.SelectedValue, ProductAmount, PriceAmount, BonusProductAmount)
                         objDB.sqlExecute("DELETE FROM PromotionLink WHERE PriceGroupID=" & CInt(PriceGroupID.Value), objCnn, objTran)
                         For i = 0 To Voucher.Items.Count - 1
                             If Voucher.Items(i).Selected = True Then
