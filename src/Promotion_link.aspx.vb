@@ -433,8 +433,8 @@ Public Class Promotions_Promotion_link
     ''' the discount TypeIDs, 2 is promotion type, 6 is condition price, 7 is confirm and 8 is
     ''' promotion level. Any other value, such as -1, shows the first panel.
     ''' </summary>
-    Sub PanelView(ByVal actionButton As Integer)
-        Select Case actionButton
+    Sub PanelView(ByVal panelNumber As Integer)
+        Select Case panelNumber
 
             Case "1" ' MemberGroup
                 Me.UsePromo.Style.Add("display", "none")
