@@ -713,7 +713,7 @@ Public Class Promotions_Promotion_link
                     Catch ex As Exception
                         ' The rollback runs after the message is set. If the rollback itself
                         ' throws, the exception leaves this handler.
-                        lb13.Text = ex.Message.ToString
+                        lb13.Text = ex.Message
                         objTran.Rollback()
                     End Try
                 ElseIf PromoType.Value = 2 Then
@@ -746,7 +746,7 @@ Public Class Promotions_Promotion_link
                         btClose.Visible = True
                         lb13.Text = "Save data successfully."
                     Catch ex As Exception
-                        lb13.Text = ex.Message.ToString
+                        lb13.Text = ex.Message
                         objTran.Rollback()
                     End Try
                 End If
@@ -865,7 +865,7 @@ Public Class Promotions_Promotion_link
                         lb13.Text = "Save data successfully."
 
                     Catch ex As Exception
-                        lb13.Text = ex.Message.ToString
+                        lb13.Text = ex.Message
                         objTran.Rollback()
                     End Try
                 ElseIf PromoType.Value = 2 Then
@@ -890,7 +890,7 @@ Public Class Promotions_Promotion_link
                         btClose.Visible = True
                         lb13.Text = "Save data successfully."
                     Catch ex As Exception
-                        lb13.Text = ex.Message.ToString
+                        lb13.Text = ex.Message
                         objTran.Rollback()
                     End Try
                 End If
@@ -1178,7 +1178,7 @@ Public Class Promotions_Promotion_link
                         lb13.Text = "Save data successfully."
 
                     Catch ex As Exception
-                        lb13.Text = ex.Message.ToString
+                        lb13.Text = ex.Message
                         objTran.Rollback()
                     End Try
                 ElseIf PromoType.Value = 2 Then
@@ -1207,7 +1207,7 @@ Public Class Promotions_Promotion_link
                         btClose.Visible = True
                         lb13.Text = "Save data successfully."
                     Catch ex As Exception
-                        lb13.Text = ex.Message.ToString
+                        lb13.Text = ex.Message
                         objTran.Rollback()
                     End Try
                 End If
@@ -1340,7 +1340,7 @@ Public Class Promotions_Promotion_link
                         lb13.Text = "Save data successfully."
 
                     Catch ex As Exception
-                        lb13.Text = ex.Message.ToString
+                        lb13.Text = ex.Message
                         objTran.Rollback()
                     End Try
                 ElseIf PromoType.Value = 2 Then
@@ -1369,7 +1369,7 @@ Public Class Promotions_Promotion_link
                         btClose.Visible = True
                         lb13.Text = "Save data successfully."
                     Catch ex As Exception
-                        lb13.Text = ex.Message.ToString
+                        lb13.Text = ex.Message
                         objTran.Rollback()
                     End Try
                 End If
@@ -1514,7 +1514,6 @@ Public Class Promotions_Promotion_link
     Sub SetLanguage()
         Dim files As String
         Dim lang As String
-        Dim rslang As Integer
         Dim listOFLang As New List(Of pRoMiSeLanguage.Language_Data)
         Dim allCtrl As Label
         Dim langData As String
@@ -1522,9 +1521,6 @@ Public Class Promotions_Promotion_link
         ' controls after that point keep the text from the markup.
         Try
 
-            rslang = 0
-
-            listOFLang = New List(Of pRoMiSeLanguage.Language_Data)
             files = "Language02.xml"
             lang = Request.PhysicalApplicationPath
             lang &= "\Resources\"
@@ -1537,11 +1533,9 @@ Public Class Promotions_Promotion_link
             For z = 0 To listOFLang.Count - 1
                 allCtrl = Me.PromoLink.FindControl("lb" & z)
                 Try
-                    langData = ""
+                    langData = listOFLang.Item(z).Lang
 
-                    langData = listOFLang.Item(z).Lang.ToString
-
-                    allCtrl.Text = "" & langData
+                    allCtrl.Text = langData
 
                 Catch ex As Exception
 
@@ -1552,37 +1546,37 @@ Public Class Promotions_Promotion_link
             ' The fixed item indexes tie each control to a position in the language list. Entries
             ' 8 and 9 label both the radio buttons and RdoNPromoAmountType.
             listOFLang = pRoMiSeLanguage.pRoMiSeLanguage.ListLangInfo(10004, 1, -1, Session("LangID"), lang)
-            RdoType_3.Text = listOFLang.Item(1).Lang.ToString
-            RdoType_4.Text = listOFLang.Item(2).Lang.ToString
-            RdoType_4_1.Text = listOFLang.Item(3).Lang.ToString
-            RdoType_4_3.Text = listOFLang.Item(4).Lang.ToString
-            RdoIsDiscount.Text = listOFLang.Item(5).Lang.ToString
-            RdoOnePrice.Text = listOFLang.Item(6).Lang.ToString
-            RdoIsBonus.Text = listOFLang.Item(7).Lang.ToString
-            RdoSameProduct.Text = listOFLang.Item(8).Lang.ToString
-            RdoOtherProduct.Text = listOFLang.Item(9).Lang.ToString
-            RdoNPromoAmountType.Items(0).Text = listOFLang.Item(8).Lang.ToString
-            RdoNPromoAmountType.Items(1).Text = listOFLang.Item(9).Lang.ToString
+            RdoType_3.Text = listOFLang.Item(1).Lang
+            RdoType_4.Text = listOFLang.Item(2).Lang
+            RdoType_4_1.Text = listOFLang.Item(3).Lang
+            RdoType_4_3.Text = listOFLang.Item(4).Lang
+            RdoIsDiscount.Text = listOFLang.Item(5).Lang
+            RdoOnePrice.Text = listOFLang.Item(6).Lang
+            RdoIsBonus.Text = listOFLang.Item(7).Lang
+            RdoSameProduct.Text = listOFLang.Item(8).Lang
+            RdoOtherProduct.Text = listOFLang.Item(9).Lang
+            RdoNPromoAmountType.Items(0).Text = listOFLang.Item(8).Lang
+            RdoNPromoAmountType.Items(1).Text = listOFLang.Item(9).Lang
 
             ' Several controls share the same entries: item 1 labels lbb1, lbb3, lbb4 and the
             ' second RdoNBaseON option, and item 2 labels lbb2, lbb5 and the first RdoNBaseON
             ' option.
             listOFLang = pRoMiSeLanguage.pRoMiSeLanguage.ListLangInfo(3, 1, -1, Session("LangID"), lang)
-            lbb0.Text = listOFLang.Item(0).Lang.ToString
-            lbb1.Text = listOFLang.Item(1).Lang.ToString
-            lbb2.Text = listOFLang.Item(2).Lang.ToString
-            lbb3.Text = listOFLang.Item(1).Lang.ToString
-            ddlDisCountTypeAmount.Items(0).Text = listOFLang.Item(0).Lang.ToString
-            ddlDisCountTypeAmount.Items(1).Text = listOFLang.Item(1).Lang.ToString
-            lbb4.Text = listOFLang.Item(1).Lang.ToString
-            lbb5.Text = listOFLang.Item(2).Lang.ToString
-            RdoNBaseON.Items(0).Text = listOFLang.Item(2).Lang.ToString
-            RdoNBaseON.Items(1).Text = listOFLang.Item(1).Lang.ToString
+            lbb0.Text = listOFLang.Item(0).Lang
+            lbb1.Text = listOFLang.Item(1).Lang
+            lbb2.Text = listOFLang.Item(2).Lang
+            lbb3.Text = listOFLang.Item(1).Lang
+            ddlDisCountTypeAmount.Items(0).Text = listOFLang.Item(0).Lang
+            ddlDisCountTypeAmount.Items(1).Text = listOFLang.Item(1).Lang
+            lbb4.Text = listOFLang.Item(1).Lang
+            lbb5.Text = listOFLang.Item(2).Lang
+            RdoNBaseON.Items(0).Text = listOFLang.Item(2).Lang
+            RdoNBaseON.Items(1).Text = listOFLang.Item(1).Lang
 
             listOFLang = pRoMiSeLanguage.pRoMiSeLanguage.ListLangInfo(10004, 2, -1, Session("LangID"), lang)
 
-            ddlOrderingPrice.Items(0).Text = listOFLang.Item(0).Lang.ToString
-            ddlOrderingPrice.Items(1).Text = listOFLang.Item(1).Lang.ToString
+            ddlOrderingPrice.Items(0).Text = listOFLang.Item(0).Lang
+            ddlOrderingPrice.Items(1).Text = listOFLang.Item(1).Lang
 
         Catch ex As Exception
 
