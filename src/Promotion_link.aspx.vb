@@ -172,11 +172,11 @@ Public Class Promotions_Promotion_link
             PriceGroupID.Value = Request.QueryString("LinkID")
             PromoType.Value = Request.QueryString("PromoType")
 
-            Dim rsRoot As New DataTable
-            rsRoot = ClsPromotions.ClsPromotion.GetPromotionDiscountType(objCnn, objDB)
+            Dim rsDiscountType As New DataTable
+            rsDiscountType = ClsPromotions.ClsPromotion.GetPromotionDiscountType(objCnn, objDB)
             RdoPromotionDiscountType.DataTextField = "Description"
             RdoPromotionDiscountType.DataValueField = "TypeID"
-            RdoPromotionDiscountType.DataSource = rsRoot
+            RdoPromotionDiscountType.DataSource = rsDiscountType
             RdoPromotionDiscountType.DataBind()
 
             Dim rsMember As New DataTable
@@ -242,9 +242,9 @@ Public Class Promotions_Promotion_link
 
                 ' The saved TypeID selects the matching radio item. If no item matches, nothing is
                 ' selected.
-                For TypeIndex = 0 To rsRoot.Rows.Count - 1
+                For TypeIndex = 0 To rsDiscountType.Rows.Count - 1
 
-                    If rsRoot.Rows(TypeIndex)("TypeID") = PriceTypeTable.Rows(0)("TypeID") Then
+                    If rsDiscountType.Rows(TypeIndex)("TypeID") = PriceTypeTable.Rows(0)("TypeID") Then
 
                         RdoPromotionDiscountType.SelectedIndex = TypeIndex
 
